@@ -1,0 +1,134 @@
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' The tests' surroundings: a fresh working folder for each test (a Windows path such as
+' C:\bravaLix\Sys is one literal file name there), the download tree that stubs/setup.sh serves,
+' the launches that the program stand-in logs, and copies of the exe started under a name.
+Friend Module Harness
+    Public Const Www As String = "/srv/versionmgt"
+    Public Dir As String        'this test's folder; the program works in Dir/work
+    Public LaunchLog As String
+
+    <DllImport("libc", EntryPoint:="symlink")>
+    Private Function SymLink(sTarget As String, sLink As String) As Integer
+    End Function
+
+    Public Sub Fresh()
+        Dir = IO.Path.Combine(IO.Path.GetTempPath(), "vmt-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        IO.Directory.CreateDirectory(Dir & "/work")
+        IO.Directory.CreateDirectory(Dir & "/Desktop")
+        Environment.CurrentDirectory = Dir & "/work"
+        'the settings file \Dorvera.tbl is read back by DataTable.ReadXml as Dorvera.tbl
+        SymLink("\Dorvera.tbl", Dir & "/work/Dorvera.tbl")
+        LaunchLog = Dir & "/launches.log"
+        Environment.SetEnvironmentVariable("VERSIONMGT_STANDIN_LOG", LaunchLog)
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Dir & "/Desktop")
+        sUserPath = "" : sDesk = Dir & "/Desktop" : sPath365 = "" : sAppStart = ""
+        sTarget = "" : sAppType = "" : sAppName = "" : sAppFolder = "" : sAppURL = ""
+        iProductType = 0 : iWith365 = 0
+    End Sub
+
+    'Mono starts a program from its path with the backslashes turned into slashes: a link there
+    'lets the program installed under the literal name start
+    Public Sub Launchable(sLiteral As String)
+        Dim sPath As String = sLiteral.Replace("\", "/")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+        SymLink(sLiteral, sPath)
+    End Sub
+
+    'the programs the stand-in saw started: "path | working folder | arguments" lines
+    Public Function Launches(Optional nWanted As Integer = 1) As String()
+        Dim dEnd As Date = Now.AddSeconds(15)
+        Do
+            If IO.File.Exists(LaunchLog) Then
+                Dim s() As String = IO.File.ReadAllLines(LaunchLog)
+                If s.Length >= nWanted Then Return s
+            End If
+            Threading.Thread.Sleep(200)
+        Loop While Now < dEnd
+        Return If(IO.File.Exists(LaunchLog), IO.File.ReadAllLines(LaunchLog), New String() {})
+    End Function
+
+    'a file that the program placed under its literal (Windows) name
+    Public Function Placed(sLiteral As String) As Boolean
+        Return IO.File.Exists(sLiteral) OrElse IO.File.Exists(Dir & "/work/" & sLiteral)
+    End Function
+
+    Public Sub Click(ctl As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, {EventArgs.Empty})
+    End Sub
+
+    'starts a copy of VersionMgt.exe named sName (in sFolder, else Dir/app) from the working folder
+    Public Function StartAs(sName As String, Optional sFolder As String = Nothing) As Process
+        Dim sApp As String = If(sFolder, Dir & "/app")
+        Dim sBin As String = AppDomain.CurrentDomain.BaseDirectory
+        IO.Directory.CreateDirectory(sApp)
+        For Each s As String In {"libkernel32.so", "StandIn.exe"}
+            IO.File.Copy(sBin & s, sApp & "/" & s, True)
+        Next
+        IO.File.Copy(sBin & "VersionMgt.exe", sApp & "/" & sName, True)
+        Dim psi As New ProcessStartInfo("mono", """" & sApp & "/" & sName & """") With {
+            .UseShellExecute = False, .WorkingDirectory = Dir & "/work"}
+        Return Process.Start(psi)
+    End Function
+
+    'waits for a visible window of the started copy whose title is sTitle, and sends it a key
+    Public Function SendKey(sTitle As String, sKey As String) As Boolean
+        Dim psi As New ProcessStartInfo("timeout", "20 xdotool search --sync --onlyvisible --name """ & sTitle & """ windowactivate --sync key --clearmodifiers " & sKey) With {
+            .UseShellExecute = False}
+        Dim p As Process = Process.Start(psi)
+        p.WaitForExit()
+        Return p.ExitCode = 0
+    End Function
+
+    Public Sub Ended(p As Process)
+        If Not p.WaitForExit(3000) Then p.Kill()
+    End Sub
+End Module
+
+' Answers the forms that the program opens modally while a test's action runs: a WinForms timer
+' hands each new modal form to the test's answer (again, until the answer takes it), and closes
+' the message boxes, keeping their texts. Answers run from the form's own message loop.
+Friend Class Answers
+    Implements IDisposable
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly Faults As New List(Of Exception)
+    Private ReadOnly oTimer As New Timer With {.Interval = 100}
+    Private ReadOnly oTaken As New HashSet(Of Form)
+    Private ReadOnly fAnswer As Func(Of Form, Boolean)
+    Private ReadOnly dDeadline As Date = Now.AddSeconds(90)
+
+    Public Sub New(Optional answer As Func(Of Form, Boolean) = Nothing)
+        fAnswer = answer
+        AddHandler oTimer.Tick, AddressOf Tick
+        oTimer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If oTaken.Contains(f) OrElse Not f.Visible OrElse Not f.Modal Then Continue For
+            oTaken.Add(f)
+            If Now > dDeadline Then
+                Faults.Add(New TimeoutException("left open: " & f.Text))
+                f.Close()
+            ElseIf f.GetType().Name = "MessageBoxForm" Then
+                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()
+            ElseIf fAnswer IsNot Nothing Then
+                f.BeginInvoke(Sub()
+                                  Try
+                                      If Not fAnswer(f) Then oTaken.Remove(f)
+                                  Catch ex As Exception
+                                      Faults.Add(ex)
+                                  End Try
+                              End Sub)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        oTimer.Dispose()
+    End Sub
+End Class
