@@ -98,7 +98,7 @@ Friend Class Answers
     Private ReadOnly oTimer As New Timer With {.Interval = 100}
     Private ReadOnly oTaken As New HashSet(Of Form)
     Private ReadOnly fAnswer As Func(Of Form, Boolean)
-    Private ReadOnly dDeadline As Date = Now.AddSeconds(90)
+    Private ReadOnly dDeadline As Date = Now.AddSeconds(60)
 
     Public Sub New(Optional answer As Func(Of Form, Boolean) = Nothing)
         fAnswer = answer
@@ -108,12 +108,15 @@ Friend Class Answers
 
     Private Sub Tick(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If oTaken.Contains(f) OrElse Not f.Visible OrElse Not f.Modal Then Continue For
-            oTaken.Add(f)
+            If Not f.Visible OrElse Not f.Modal Then Continue For
             If Now > dDeadline Then
                 Faults.Add(New TimeoutException("left open: " & f.Text))
                 f.Close()
-            ElseIf f.GetType().Name = "MessageBoxForm" Then
+                Continue For
+            End If
+            If oTaken.Contains(f) Then Continue For
+            oTaken.Add(f)
+            If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                 f.Close()
             ElseIf fAnswer IsNot Nothing Then
