@@ -11,7 +11,7 @@ Module Module1
     Public iProductType As Integer = 0
     Public sDesk As String = ""
     Public sTarget As String = "" '某款发票税控软件执行文件的目标路径及文件名
-    Public sPath365 As String = "" 'eTax365客户端安装路径
+    Public sPath365 As String = "" 'bravaLix客户端安装路径
     Private sProd As String = ""
     Private sVer As String = ""
     Private nCounter As Integer = 0
@@ -241,14 +241,14 @@ Module Module1
         If Asc(s) > 68 Then
             s = ""
         End If
-        If Not s.EndsWith("\eTax365") Then
+        If Not s.EndsWith("\bravaLix") Then
             With My.Computer.FileSystem
-                If .DirectoryExists("C:\eTax365") Then
-                    s = "C:\eTax365"
-                ElseIf .DirectoryExists("D:\eTax365") Then
-                    s = "D:\eTax365"
+                If .DirectoryExists("C:\bravaLix") Then
+                    s = "C:\bravaLix"
+                ElseIf .DirectoryExists("D:\bravaLix") Then
+                    s = "D:\bravaLix"
                 Else
-                    s = "C:\eTax365"
+                    s = "C:\bravaLix"
                 End If
             End With
         End If
