@@ -104,7 +104,7 @@ Public Class FrmBrowser
     End Sub
 
     Private Function InstallOrUpgrade() As Int16
-        Dim sPath365 As String = TextBoxPath.Text.Trim
+        sPath365 = TextBoxPath.Text.Trim
 
         ProgressBar1.Visible = True
         With ProgressBar1
