@@ -63,7 +63,7 @@ Friend Module Harness
     'starts a copy of VersionMgt.exe named sName (in sFolder, else Dir/app) from the working folder
     Public Function StartAs(sName As String, Optional sFolder As String = Nothing) As Process
         Dim sApp As String = If(sFolder, Dir & "/app")
-        Dim sBin As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim sBin As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
         IO.Directory.CreateDirectory(sApp)
         For Each s As String In {"libkernel32.so", "StandIn.exe"}
             IO.File.Copy(sBin & s, sApp & "/" & s, True)
@@ -84,9 +84,24 @@ Friend Module Harness
     End Function
 
     Public Sub Ended(p As Process)
-        If Not p.WaitForExit(3000) Then p.Kill()
+        If Not p.WaitForExit(20000) Then p.Kill()
     End Sub
 End Module
+
+' A file that the download stand-in lacks until this is disposed, as when its host can't be reached
+Friend Class Withheld
+    Implements IDisposable
+    Private ReadOnly sFile As String
+
+    Public Sub New(sHostFile As String)
+        sFile = Www & "/" & sHostFile
+        IO.File.Move(sFile, sFile & ".withheld")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IO.File.Move(sFile & ".withheld", sFile)
+    End Sub
+End Class
 
 ' Answers the forms that the program opens modally while a test's action runs: a WinForms timer
 ' hands each new modal form to the test's answer (again, until the answer takes it), and closes
@@ -95,7 +110,7 @@ Friend Class Answers
     Implements IDisposable
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly Faults As New List(Of Exception)
-    Private ReadOnly oTimer As New Timer With {.Interval = 100}
+    Private ReadOnly oTimer As New Timer With {.Interval = 50}
     Private ReadOnly oTaken As New HashSet(Of Form)
     Private ReadOnly fAnswer As Func(Of Form, Boolean)
     Private ReadOnly dDeadline As Date = Now.AddSeconds(60)
@@ -112,14 +127,10 @@ Friend Class Answers
             If Now > dDeadline Then
                 Faults.Add(New TimeoutException("left open: " & f.Text))
                 f.Close()
-                Continue For
-            End If
-            If oTaken.Contains(f) Then Continue For
-            oTaken.Add(f)
-            If f.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                f.Close()
-            ElseIf fAnswer IsNot Nothing Then
+            ElseIf f.GetType().Name = "MessageBoxForm" Then
+                If oTaken.Add(f) Then Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                f.Close()   'again at the next tick where a box that has just opened ignores it
+            ElseIf fAnswer IsNot Nothing AndAlso oTaken.Add(f) Then
                 f.BeginInvoke(Sub()
                                   Try
                                       If Not fAnswer(f) Then oTaken.Remove(f)
