@@ -15,6 +15,10 @@ Friend Module Harness
     Private Function SymLink(sTarget As String, sLink As String) As Integer
     End Function
 
+    <DllImport("libc", EntryPoint:="chmod")>
+    Public Function ChMod(sPath As String, iMode As Integer) As Integer
+    End Function
+
     Public Sub Fresh()
         Dir = IO.Path.Combine(IO.Path.GetTempPath(), "vmt-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         IO.Directory.CreateDirectory(Dir & "/work")
@@ -35,19 +39,22 @@ Friend Module Harness
     Public Sub Launchable(sLiteral As String)
         Dim sPath As String = sLiteral.Replace("\", "/")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
-        SymLink(sLiteral, sPath)
+        SymLink(If(sLiteral.StartsWith("/"), sLiteral, Dir & "/work/" & sLiteral), sPath)
     End Sub
+
+    'waits up to 15 s for a condition
+    Public Function Eventually(bDone As Func(Of Boolean)) As Boolean
+        Dim dEnd As Date = Now.AddSeconds(15)
+        Do Until bDone()
+            If Now > dEnd Then Return False
+            Threading.Thread.Sleep(200)
+        Loop
+        Return True
+    End Function
 
     'the programs the stand-in saw started: "path | working folder | arguments" lines
     Public Function Launches(Optional nWanted As Integer = 1) As String()
-        Dim dEnd As Date = Now.AddSeconds(15)
-        Do
-            If IO.File.Exists(LaunchLog) Then
-                Dim s() As String = IO.File.ReadAllLines(LaunchLog)
-                If s.Length >= nWanted Then Return s
-            End If
-            Threading.Thread.Sleep(200)
-        Loop While Now < dEnd
+        Eventually(Function() IO.File.Exists(LaunchLog) AndAlso IO.File.ReadAllLines(LaunchLog).Length >= nWanted)
         Return If(IO.File.Exists(LaunchLog), IO.File.ReadAllLines(LaunchLog), New String() {})
     End Function
 
@@ -74,14 +81,12 @@ Friend Module Harness
         Return Process.Start(psi)
     End Function
 
-    'waits for a visible window of the started copy whose title is sTitle, and sends it a key
-    Public Function SendKey(sTitle As String, sKey As String) As Boolean
-        Dim psi As New ProcessStartInfo("timeout", "20 xdotool search --sync --onlyvisible --name """ & sTitle & """ windowactivate --sync key --clearmodifiers " & sKey) With {
-            .UseShellExecute = False}
-        Dim p As Process = Process.Start(psi)
+    'waits for a visible window whose name matches sName (ASCII), then presses sKey in the focused window
+    Public Sub Press(sName As String, sKey As String)
+        Dim p As Process = Process.Start(New ProcessStartInfo("sh", "-c ""timeout 20 xdotool search --sync --onlyvisible --name '" & sName &
+                                                              "' >/dev/null; sleep 0.5; xdotool key --clearmodifiers " & sKey & """") With {.UseShellExecute = False})
         p.WaitForExit()
-        Return p.ExitCode = 0
-    End Function
+    End Sub
 
     Public Sub Ended(p As Process)
         If Not p.WaitForExit(20000) Then p.Kill()
