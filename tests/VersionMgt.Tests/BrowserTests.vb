@@ -8,23 +8,16 @@ Public Class BrowserTests
 
     'installs the browser from the menu in install mode into sPath, answering OK to the registration
     Private Function InstallFromMenu(sPath As String) As Answers
-        Dim ans As New Answers(Function(f As Form)
-                                   If TypeOf f Is VersionMgt.FrmBrowser Then
-                                       CType(f, VersionMgt.FrmBrowser).TextBoxPath.Text = sPath
-                                       CType(f, VersionMgt.FrmBrowser).Button1.PerformClick()
-                                       f.Close()
-                                   ElseIf TypeOf f Is VersionMgt.DialogRegistry Then
-                                       CType(f, VersionMgt.DialogRegistry).OK_Button.PerformClick()
-                                   End If
-                                   Return True
-                               End Function)
-        Using frm As New VersionMgt.FrmAll()
-            frm.Show()
-            frm.RadioInstall.Checked = True
-            Click(frm.LabelBrowser)
-        End Using
-        ans.Dispose()
-        Return ans
+        Return ClickOnMenu("LabelBrowser", True, Function(f As Form)
+                                                     If TypeOf f Is VersionMgt.FrmBrowser Then
+                                                         CType(f, VersionMgt.FrmBrowser).TextBoxPath.Text = sPath
+                                                         CType(f, VersionMgt.FrmBrowser).Button1.PerformClick()
+                                                         f.Close()
+                                                     ElseIf TypeOf f Is VersionMgt.DialogRegistry Then
+                                                         CType(f, VersionMgt.DialogRegistry).OK_Button.PerformClick()
+                                                     End If
+                                                     Return True
+                                                 End Function)
     End Function
 
     <Fact>
@@ -71,25 +64,20 @@ Public Class BrowserTests
     Public Sub BrowserStepOnDLeadsTheProductToDAndCancelRegistersNothing()
         My.Computer.Registry.CurrentUser.DeleteSubKey(AppPaths, False)
         Dim sProductPath As String = ""
-        Using frm As New VersionMgt.FrmAll(),
-              ans As New Answers(Function(f As Form)
-                                     If TypeOf f Is VersionMgt.FrmBrowser Then
-                                         CType(f, VersionMgt.FrmBrowser).DToolStripMenuItem.PerformClick()
-                                         CType(f, VersionMgt.FrmBrowser).Button1.PerformClick()
-                                     ElseIf TypeOf f Is VersionMgt.DialogRegistry Then
-                                         CType(f, VersionMgt.DialogRegistry).Cancel_Button.PerformClick()
-                                     ElseIf TypeOf f Is VersionMgt.Main Then
-                                         sProductPath = CType(f, VersionMgt.Main).TextBoxPath.Text
-                                         If sProductPath = "" Then Return False
-                                         f.Close()
-                                     End If
-                                     Return True
-                                 End Function)
-            frm.Show()
-            frm.RadioInstall.Checked = True
-            Click(frm.LabelAutoInv)
-            Assert.Equal("", String.Join(vbLf, ans.Faults))
-        End Using
+        Dim ans As Answers = ClickOnMenu("LabelAutoInv", True, Function(f As Form)
+                                                                   If TypeOf f Is VersionMgt.FrmBrowser Then
+                                                                       CType(f, VersionMgt.FrmBrowser).DToolStripMenuItem.PerformClick()
+                                                                       CType(f, VersionMgt.FrmBrowser).Button1.PerformClick()
+                                                                   ElseIf TypeOf f Is VersionMgt.DialogRegistry Then
+                                                                       CType(f, VersionMgt.DialogRegistry).Cancel_Button.PerformClick()
+                                                                   ElseIf TypeOf f Is VersionMgt.Main Then
+                                                                       sProductPath = CType(f, VersionMgt.Main).TextBoxPath.Text
+                                                                       If sProductPath = "" Then Return False
+                                                                       f.Close()
+                                                                   End If
+                                                                   Return True
+                                                               End Function)
+        Assert.Equal("", String.Join(vbLf, ans.Faults))
         Assert.True(IO.File.Exists("D:\bravaLix\Sys\TaxBrowser.exe"))
         Assert.Equal("D:\bravaLix", sPath365)
         Assert.Equal("D:\bravaLix", sProductPath)
@@ -147,7 +135,7 @@ Public Class BrowserTests
     <Fact>
     Public Sub WithNothingInstalledTheRunLabelsOpenTheInstaller()
         Dim opened As New List(Of String)
-        Using frm As New VersionMgt.FrmAll(),
+        Using frm As VersionMgt.FrmAll = OpenMenu(),
               ans As New Answers(Function(f As Form)
                                      If TypeOf f Is VersionMgt.FrmBrowser Then
                                          With CType(f, VersionMgt.FrmBrowser)
@@ -158,7 +146,6 @@ Public Class BrowserTests
                                      End If
                                      Return True
                                  End Function)
-            frm.Show()
             Click(frm.LabelBrowser)
             GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
                 Invoke(frm.LinkLabel1, {New LinkLabelLinkClickedEventArgs(frm.LinkLabel1.Links(0))})

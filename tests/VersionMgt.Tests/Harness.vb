@@ -67,6 +67,31 @@ Friend Module Harness
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, {EventArgs.Empty})
     End Sub
 
+    'the menu as a person finds it before a click: shown and activated (its first activation starts
+    'the product of iProductType, as under a product's name)
+    Public Function OpenMenu() As VersionMgt.FrmAll
+        Dim frm As New VersionMgt.FrmAll()
+        Dim bActive As Boolean = False
+        AddHandler frm.Activated, Sub() bActive = True
+        frm.Show()
+        Eventually(Function()
+                       Application.DoEvents()
+                       Return bActive
+                   End Function)
+        Return frm
+    End Function
+
+    'clicks a label of the menu in install or run mode, answering the forms that it opens
+    Public Function ClickOnMenu(sLabel As String, bInstall As Boolean, answer As Func(Of Form, Boolean)) As Answers
+        Dim ans As New Answers(answer)
+        Using frm As VersionMgt.FrmAll = OpenMenu()
+            frm.RadioInstall.Checked = bInstall
+            Click(frm.Controls(sLabel))
+        End Using
+        ans.Dispose()
+        Return ans
+    End Function
+
     'starts a copy of VersionMgt.exe named sName (in sFolder, else Dir/app) from the working folder
     Public Function StartAs(sName As String, Optional sFolder As String = Nothing) As Process
         Dim sApp As String = If(sFolder, Dir & "/app")

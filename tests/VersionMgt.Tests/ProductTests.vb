@@ -24,16 +24,8 @@ Public Class ProductTests
                End Function
     End Function
 
-    'clicks AutoInvoice on the menu, in install or run mode
     Private Function ClickAutoInvoice(bInstall As Boolean, answer As Func(Of Form, Boolean)) As Answers
-        Dim ans As New Answers(answer)
-        Using frm As New VersionMgt.FrmAll()
-            frm.Show()
-            frm.RadioInstall.Checked = bInstall
-            Click(frm.LabelAutoInv)
-        End Using
-        ans.Dispose()
-        Return ans
+        Return ClickOnMenu("LabelAutoInv", bInstall, answer)
     End Function
 
     'AutoInvoice as an earlier install left it: an older build, and the db folder with its version unless bNoDb

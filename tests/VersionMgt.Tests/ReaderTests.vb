@@ -7,8 +7,7 @@ Public Class ReaderTests
     <Fact>
     Public Sub TheReaderIsInstalledInInstallModeAndStartedInRunMode()
         Const sReader As String = "C:\XML365\InvoiceReader.exe"
-        Using frm As New VersionMgt.FrmAll(), ans As New Answers()
-            frm.Show()
+        Using frm As VersionMgt.FrmAll = OpenMenu(), ans As New Answers()
             frm.RadioInstall.Checked = True
             'Shell, which starts it with /install, refuses here a fresh copy: it is not marked executable
             Dim ex As Exception = Assert.Throws(Of Reflection.TargetInvocationException)(Sub() Click(frm.LabelXML))

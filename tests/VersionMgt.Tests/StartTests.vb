@@ -6,9 +6,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub MenuOpensInRunModeAndRadiosSwitchModeAndPrompt()
-        Using frm As New VersionMgt.FrmAll()
-            frm.Show()
-            Application.DoEvents()
+        Using frm As VersionMgt.FrmAll = OpenMenu()
             Assert.True(frm.RadioRun.Checked)
             Assert.Equal("点击选择要运行的软件：", frm.Lbl2.Text)
 
