@@ -3,7 +3,7 @@
 # - the vendor's download servers: nginx on 127.0.0.1:443 serving $WWW/<host>/ for every https
 #   host the code names, through /etc/hosts lines and a self-signed certificate trusted by Mono;
 # - kernel32 (kernel32.c -> libkernel32.so), WScript.Shell and the installed programs (StandIn.exe),
-#   placed in stubs/out/ and beside the built VersionMgt.exe;
+#   built into stubs/out/, whence start.sh and the tests place them beside VersionMgt.exe;
 # - a display: Xvfb :99 with openbox, when DISPLAY is not set.
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
@@ -15,7 +15,6 @@ mkdir -p "$here/out"
 gcc -shared -fPIC -O2 -o "$here/out/libkernel32.so" "$here/kernel32.c"
 dotnet build -nologo -v q "-clp:ErrorsOnly;NoSummary" "$here/StandIn/StandIn.vbproj" -o "$here/out"
 dotnet build -nologo -v q "-clp:ErrorsOnly;NoSummary" "$here/../src/VersionMgt.vbproj"
-cp "$here/out/libkernel32.so" "$here/out/StandIn.exe" "$here/../src/bin/Debug/net48/"
 
 # the download tree: every file the code downloads from each host
 rm -rf "$WWW" && for h in $hosts; do mkdir -p "$WWW/$h.example"; done

@@ -8,6 +8,7 @@ Imports System.Runtime.InteropServices
 ' the launches that the program stand-in logs, and copies of the exe started under a name.
 Friend Module Harness
     Public Const Www As String = "/srv/versionmgt"
+    Public ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"   'VersionMgt.exe and the stand-ins
     Public Dir As String        'this test's folder; the program works in Dir/work
     Public LaunchLog As String
 
@@ -95,12 +96,11 @@ Friend Module Harness
     'starts a copy of VersionMgt.exe named sName (in sFolder, else Dir/app) from the working folder
     Public Function StartAs(sName As String, Optional sFolder As String = Nothing) As Process
         Dim sApp As String = If(sFolder, Dir & "/app")
-        Dim sBin As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
         IO.Directory.CreateDirectory(sApp)
         For Each s As String In {"libkernel32.so", "StandIn.exe"}
-            IO.File.Copy(sBin & s, sApp & "/" & s, True)
+            IO.File.Copy(Bin & s, sApp & "/" & s, True)
         Next
-        IO.File.Copy(sBin & "VersionMgt.exe", sApp & "/" & sName, True)
+        IO.File.Copy(Bin & "VersionMgt.exe", sApp & "/" & sName, True)
         Dim psi As New ProcessStartInfo("mono", """" & sApp & "/" & sName & """") With {
             .UseShellExecute = False, .WorkingDirectory = Dir & "/work"}
         Return Process.Start(psi)

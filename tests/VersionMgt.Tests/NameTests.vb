@@ -9,7 +9,7 @@ Public Class NameTests
         Dim sPath As String = Dir & "/inst\" & sFolder
         IO.Directory.CreateDirectory(sPath & "\db")
         IO.File.WriteAllText(sPath & "\db\Ver" & iType & ".txt", "1.2")
-        IO.File.Copy(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/StandIn.exe", sPath & "\Sys\" & sType & ".exe")
+        IO.File.Copy(Bin & "StandIn.exe", sPath & "\Sys\" & sType & ".exe")
         SaveQFSettings(sType, sPath & "\Sys\" & sType & ".exe", 2)
         Launchable(sPath & "\Sys\" & sType & ".exe")
     End Sub
