@@ -174,6 +174,7 @@ Public Class Main
                 sPath365 = Module1.GetDefaultPath365(Application.StartupPath)
             End If
             Label1.Text = "检查环境：ixdaTor...."
+            Dim sType As String = sAppType, sName As String = sAppName, sURL As String = sAppURL
             With FrmBrowser
                 If .CheckBrowserExists(1) < 1 Then
                     .Q_AutoInstall = 1
@@ -181,6 +182,7 @@ Public Class Main
                     .Dispose()
                 End If
             End With
+            sAppType = sType : sAppName = sName : sAppURL = sURL
             sTarget = sPath365 & "\Sys\TaxBrowser.exe"
             If Not My.Computer.FileSystem.FileExists(sTarget) Then Button1.Enabled = True : Exit Sub
 

@@ -106,10 +106,11 @@ Friend Module Harness
         Return Process.Start(psi)
     End Function
 
-    'waits for a visible window whose name matches sName (ASCII), then presses sKey in the focused window
-    Public Sub Press(sName As String, sKey As String)
+    'waits for a visible window whose name matches sName (ASCII), then presses sKey in the focused window and types sText
+    Public Sub Press(sName As String, sKey As String, Optional sText As String = "")
         Dim p As Process = Process.Start(New ProcessStartInfo("sh", "-c ""timeout 20 xdotool search --sync --onlyvisible --name '" & sName &
-                                                              "' >/dev/null; sleep 0.5; xdotool key --clearmodifiers " & sKey & """") With {.UseShellExecute = False})
+                                                              "' >/dev/null; sleep 0.5; xdotool key --clearmodifiers " & sKey &
+                                                              "; xdotool type '" & sText & "'""") With {.UseShellExecute = False})
         p.WaitForExit()
     End Sub
 

@@ -33,6 +33,29 @@ Public Class NameTests
     End Sub
 
     <Fact>
+    Public Sub AProductByNameInstallsItselfAfterTheBrowserCheck()
+        Dim sBrowser As String = Dir & "/inst\bravaLix"
+        IO.File.WriteAllText(sBrowser & "\Sys\TaxBrowser.exe", "installed")
+        SaveQFSettings("TaxBrowser", sBrowser & "\Sys\TaxBrowser.exe", 2)
+        Dim sPath As String = Dir & "/inst\EasyVAT"
+        Launchable(sPath & "\Sys\EasyVAT.exe")
+
+        Dim p As Process = StartAs("\EasyVAT.exe", sBrowser)    'from the browser's folder, where it finds the browser
+        Press("^TaxBrowser$", "alt+F4")                 'the browser's step one
+        Press("^EasyVAT", "alt Tab ctrl+a", sPath)      'its installer (Alt let go after alt+F4): the folder typed in
+        Press("^EasyVAT", "shift+Tab Return")
+        Press("^TaxBrowser$", "alt+F4")                 'the installer's own browser check
+        Press("^VersionMgt$", "Return")                 'the install's closing message
+        Ended(p)
+
+        Assert.Equal(IO.File.ReadAllBytes(Www & "/downloads-b.example/EasyVAT.exe"), IO.File.ReadAllBytes(sPath & "\Sys\EasyVAT.exe"))
+        Assert.Equal(sBrowser & "\Sys\TaxBrowser.exe", GetQFSettings("TaxBrowser"))
+        Assert.Equal(sPath & "\Sys\EasyVAT.exe", GetQFSettings("EasyVAT"))
+        Assert.Equal("TargetPath=" & sPath & "\Sys\EasyVAT.exe", IO.File.ReadAllLines(sPath & "\EasyVAT批量开票助理.lnk")(0))
+        Assert.Contains("inst\EasyVAT\Sys\EasyVAT.exe | ", Launches()(0))
+    End Sub
+
+    <Fact>
     Public Sub QuickTaxByNameInstallsIntoQuickHRsFolderWithADesktopShortcut()
         Dim sPath As String = Dir & "/inst\QuickHR"
         SaveQFSettings("QuickHR", sPath & "\Sys\QuickHR.exe", 2)
