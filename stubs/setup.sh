@@ -62,6 +62,6 @@ CONF
 if pgrep -x nginx >/dev/null; then nginx -s reload; else nginx; fi
 
 # a display with a window manager (Form.Activated needs one)
-if [ -z "${DISPLAY:-}" ] && [ ! -e /tmp/.X11-unix/X99 ]; then
-  (Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &) && sleep 1 && (DISPLAY=:99 openbox >/dev/null 2>&1 &)
+if [ -z "${DISPLAY:-}" ] && ! pgrep -x Xvfb >/dev/null; then
+  (Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &) && sleep 2 && (DISPLAY=:99 openbox >/dev/null 2>&1 &)
 fi
