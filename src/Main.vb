@@ -205,7 +205,7 @@ Public Class Main
         Application.DoEvents()
 
         Dim i As Integer = sPath.LastIndexOf("\")
-        Dim sPath4Work As String = sPath.Substring(0, i)
+        Dim sPath4Work As String = If(i < 0, sPath, sPath.Substring(0, i))
         Dim iRet As Short = 0
 
         Try
@@ -525,7 +525,7 @@ Public Class Main
         End If
 
         Dim i As Integer = sPath365.LastIndexOf("\")
-        Dim sPath4Work As String = sPath365.Substring(0, i)
+        Dim sPath4Work As String = If(i < 0, sPath365, sPath365.Substring(0, i))
         Dim iRet As Short = 0
 
         Try

@@ -341,7 +341,7 @@ Public Class FrmBrowser
         End If
         nPos = sPath365.LastIndexOf("\")
 
-        sFolder = sPath365.Substring(0, nPos)
+        sFolder = If(nPos < 0, sPath365, sPath365.Substring(0, nPos))
 
         i = 0
         Try

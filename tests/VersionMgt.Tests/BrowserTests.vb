@@ -96,6 +96,16 @@ Public Class BrowserTests
     End Sub
 
     <Fact>
+    Public Sub ADriveRootTypedGetsItsBravaLixFolder()
+        Dim ans As Answers = InstallFromMenu("D:\")
+
+        Assert.IsType(Of ComponentModel.Win32Exception)(Assert.Single(ans.Faults))   'the start from a drive path, which Mono drops
+        Assert.Equal({"恭喜，已经顺利下载软件包，您可以开始使用税局专用浏览器了！"}, ans.Messages.ToArray())
+        Assert.True(IO.File.Exists("D:\bravaLix\Sys\TaxBrowser.exe"))
+        Assert.Equal("D:\bravaLix\Sys", GetQFSettings("bravaLix"))
+    End Sub
+
+    <Fact>
     Public Sub DefaultBrowserFolderIsTheBravaLixFolderOnCOrD()
         Assert.Equal("C:\bravaLix", GetDefaultPath365("/usr/lib/versionmgt"))
         Assert.Equal("C:\bravaLix", GetDefaultPath365("E:\bravaLix"))

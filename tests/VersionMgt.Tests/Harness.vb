@@ -136,7 +136,8 @@ End Class
 
 ' Answers the forms that the program opens modally while a test's action runs: a WinForms timer
 ' hands each new modal form to the test's answer (again, until the answer takes it), and closes
-' the message boxes, keeping their texts. Answers run from the form's own message loop.
+' the message boxes, keeping their texts, and a form whose answer fails, keeping the fault. Answers
+' run from the form's own message loop.
 Friend Class Answers
     Implements IDisposable
     Public ReadOnly Messages As New List(Of String)
@@ -167,6 +168,7 @@ Friend Class Answers
                                       If Not fAnswer(f) Then oTaken.Remove(f)
                                   Catch ex As Exception
                                       Faults.Add(ex)
+                                      f.Close()
                                   End Try
                               End Sub)
             End If

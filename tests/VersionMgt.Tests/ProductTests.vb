@@ -66,6 +66,16 @@ Public Class ProductTests
     End Sub
 
     <Fact>
+    Public Sub ADriveRootTypedGetsTheProductsFolder()
+        Dim ans As Answers = ClickAutoInvoice(True, Installer("D:\bravaLix", "D:\"))
+
+        Assert.IsType(Of ComponentModel.Win32Exception)(Assert.Single(ans.Faults))   'the start from a drive path, which Mono drops
+        Assert.Equal({Done}, ans.Messages.ToArray())
+        Assert.True(Placed("D:\AutoInvoice\Sys\AutoInvoice.exe"))
+        Assert.Equal("D:\AutoInvoice\Sys\AutoInvoice.exe", GetQFSettings("AutoInvoice"))
+    End Sub
+
+    <Fact>
     Public Sub AnInstallOverAnOlderBuildReplacesItThroughTheBak()
         Dim sPath As String = Installed()
 
