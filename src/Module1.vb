@@ -238,7 +238,7 @@ Module Module1
     Public Function GetDefaultPath365(sCurrentPath As String) As String
         Dim s As String = sCurrentPath
         '若首字母不是盘符代码则重新来
-        If Asc(s) > 68 Then
+        If s = "" OrElse Asc(s) > 68 Then
             s = ""
         End If
         If Not s.EndsWith("\bravaLix") Then

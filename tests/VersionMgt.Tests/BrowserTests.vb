@@ -107,6 +107,7 @@ Public Class BrowserTests
 
     <Fact>
     Public Sub DefaultBrowserFolderIsTheBravaLixFolderOnCOrD()
+        Assert.Equal("C:\bravaLix", GetDefaultPath365(""))
         Assert.Equal("C:\bravaLix", GetDefaultPath365("/usr/lib/versionmgt"))
         Assert.Equal("C:\bravaLix", GetDefaultPath365("E:\bravaLix"))
         Assert.Equal("D:\tools\bravaLix", GetDefaultPath365("D:\tools\bravaLix"))
