@@ -788,10 +788,11 @@ L0:
             Dim request As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(uri), System.Net.HttpWebRequest)
             request.AddRange(n)
 
-            Dim response As System.Net.HttpWebResponse = CType(request.GetResponse(), System.Net.HttpWebResponse)
-            fDown.Seek(n, IO.SeekOrigin.Current)
+            Dim response As System.Net.HttpWebResponse = Nothing
             ' 开始下载 
             Try
+                response = CType(request.GetResponse(), System.Net.HttpWebResponse)
+                fDown.Seek(n, IO.SeekOrigin.Current)
                 nRead = response.GetResponseStream().Read(fBuf, 0, 2560)
 
                 While nRead > 0
@@ -811,16 +812,18 @@ L0:
                 iRet = 1
             Catch
                 fDown.Close()
+                If response IsNot Nothing Then response.Close()
                 iRet = -1
             End Try
         Else
             Dim fDown As IO.FileStream = IO.File.Create(fileTemp)
 
             Dim request As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(uri), System.Net.HttpWebRequest)
-            Dim response As System.Net.HttpWebResponse = CType(request.GetResponse(), System.Net.HttpWebResponse)
+            Dim response As System.Net.HttpWebResponse = Nothing
 
             ' 开始下载 
             Try
+                response = CType(request.GetResponse(), System.Net.HttpWebResponse)
                 nRead = response.GetResponseStream().Read(fBuf, 0, 2560)
 
                 While nRead > 0
@@ -840,6 +843,7 @@ L0:
                 iRet = 1
             Catch
                 fDown.Close()
+                If response IsNot Nothing Then response.Close()
                 iRet = -1
             End Try
         End If
