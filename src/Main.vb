@@ -389,7 +389,7 @@ Public Class Main
                             .DeleteFile(sSource)
                             iRet = 2
                         Catch ex As Exception
-                            MsgBox("请手动删除以下文件以进行更新:" & vbCrLf & vbCrLf & sTarget, MsgBoxStyle.Critical)
+                            MsgBox("请手动删除以下文件以进行更新:" & vbCrLf & vbCrLf & sSource, MsgBoxStyle.Critical)
                         End Try
                     End If
                 Else

@@ -214,7 +214,7 @@ Public Class FrmBrowser
                             .DeleteFile(sBak)
                             i = 1
                         Catch ex As Exception
-                            MsgBox("请手动删除以下文件以进行更新:" & vbCrLf & vbCrLf & sTarget, vbCritical)
+                            MsgBox("请手动删除以下文件以进行更新:" & vbCrLf & vbCrLf & sBak, vbCritical)
                         End Try
                     End If
                 Else
