@@ -227,6 +227,7 @@ Public Class FrmBrowser
                         Label1.Text = "恭喜，已完成相关软件的下载"
                         i = 3
                     Catch ex As Exception
+                        i = 0
                         MsgBox("请确保网络连接以完成软件下载与升级更新:" & sAppType, vbCritical)
                         Label1.Text = "请确保网络连接以进行更新升级"
                     End Try
