@@ -180,6 +180,7 @@ Public Class FrmBrowser
         End If
 
         If DownloadEdgeBrowser(sPath4Target) < 5 Then
+            Button1.Enabled = True
             InstallOrUpgrade = 0
             Exit Function
         End If
@@ -281,6 +282,7 @@ Public Class FrmBrowser
                 MsgBox("恭喜，已经顺利下载软件包，您可以开始使用税局专用浏览器了！", vbInformation)
             End If
         Else
+            Button1.Enabled = True
             InstallOrUpgrade = 0
             Exit Function
         End If
