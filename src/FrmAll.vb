@@ -50,12 +50,16 @@ Public Class FrmAll
     End Sub
     Private Sub Label_MouseEnter(sender As Object, e As EventArgs)
         Dim lablex As Label = CType(sender, Label)
-        lablex.Font = New Font(lablex.Font, FontStyle.Underline)
+        Dim fOld As Font = lablex.Font
+        lablex.Font = New Font(fOld, FontStyle.Underline)
+        fOld.Dispose()
     End Sub
 
     Private Sub Label_MouseLeave(sender As Object, e As EventArgs)
         Dim lablex As Label = CType(sender, Label)
-        lablex.Font = New Font(lablex.Font, FontStyle.Regular)
+        Dim fOld As Font = lablex.Font
+        lablex.Font = New Font(fOld, FontStyle.Regular)
+        fOld.Dispose()
     End Sub
 
     Private Sub RadioRun_CheckedChanged(sender As Object, e As EventArgs) Handles RadioRun.CheckedChanged
