@@ -63,7 +63,7 @@ Public Class FrmBrowser
         iRun = 0
     End Sub
 
-    Private Sub ButtonFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonDisk.Click
+    Private Sub ButtonDisk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonDisk.Click
         ShowMenu4Disks()
     End Sub
 
@@ -322,7 +322,7 @@ Public Class FrmBrowser
         InstallOrUpgrade = 1
     End Function
 
-    '下载微软Edge 浏览器目录到 sAppPath Default: 
+    '下载微软Edge 浏览器组件到 sPath365
     Private Function DownloadEdgeBrowser(ByVal sPath365 As String) As Int16
         Dim i As Int16
         Dim nTemp As Integer
