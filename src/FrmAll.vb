@@ -220,7 +220,7 @@ Public Class FrmAll
     End Sub
     Private Sub CheckReader2Install(iForce As Int16)
 
-        Dim iDotNetVer As Int16
+        Dim iRet As Int16
         Dim sAppPath As String = "C:\XML365", sSysPath As String
         If My.Computer.FileSystem.DirectoryExists(sAppPath) = False Then
             My.Computer.FileSystem.CreateDirectory(sAppPath)
@@ -245,38 +245,38 @@ Public Class FrmAll
             sSysPath = sAppFolder.Substring(0, iLen - 4)
         End If
         Dim sTmpTarget As String = sSysPath + "\xmlReader.exe"
-        iDotNetVer = 0
+        iRet = 0
         With My.Computer.FileSystem
             Try
                 If .FileExists(sTmpTarget) Then
                     .DeleteFile(sTmpTarget)
                 End If
             Catch ex As Exception
-                iDotNetVer = -1
+                iRet = -1
                 MsgBox("需要手动删除：" + sTmpTarget, MsgBoxStyle.Critical)
             End Try
         End With
-        If iDotNetVer < 0 Then
+        If iRet < 0 Then
             Return
         End If
         Try
             My.Computer.Network.DownloadFile("https://downloads-a.example/InvoiceReader.exe", sTmpTarget)
             Thread.Sleep(300)
         Catch ex As Exception
-            iDotNetVer = -1
+            iRet = -1
             MsgBox("Failed to download:" + vbCrLf + ex.Message, MsgBoxStyle.Critical, "xmlReader")
         End Try
-        If iDotNetVer < 0 Then
+        If iRet < 0 Then
             Return
         End If
         Unlock4File(sTmpTarget)
         Try
             My.Computer.FileSystem.CopyFile(sTmpTarget, sTarget, True)
         Catch ex As Exception
-            iDotNetVer = -1
+            iRet = -1
             MsgBox("Failed to copy." + vbCrLf + ex.Message, MsgBoxStyle.Critical, "InvoiceReader")
         End Try
-        If iDotNetVer < 0 Then
+        If iRet < 0 Then
             Return
         End If
 
