@@ -94,16 +94,16 @@ Public Class Main
             Check2Upgrade(sVerNum)
         End If
 
-        Dim wgt As New Process()
-        Dim wgtInfo As ProcessStartInfo = wgt.StartInfo
+        Dim oProcess As New Process()
+        Dim oStartInfo As ProcessStartInfo = oProcess.StartInfo
 
-        wgtInfo.FileName = sTarget
-        wgtInfo.WorkingDirectory = sAppStart & "\Sys"
-        wgtInfo.WindowStyle = ProcessWindowStyle.Normal
+        oStartInfo.FileName = sTarget
+        oStartInfo.WorkingDirectory = sAppStart & "\Sys"
+        oStartInfo.WindowStyle = ProcessWindowStyle.Normal
 
-        wgt.Start()
+        oProcess.Start()
         Threading.Thread.Sleep(1200)    '暂停1.2秒
-        iProcessID = wgt.Id
+        iProcessID = oProcess.Id
 
         If iProcessID > 1 Then
             Try
@@ -452,16 +452,16 @@ Public Class Main
 
             MsgBox("恭喜，已经顺利下载软件包，您可以开始使用了！", MsgBoxStyle.Information)
 
-            Dim wgt As New Process()
-            Dim wgtInfo As ProcessStartInfo = wgt.StartInfo
+            Dim oProcess As New Process()
+            Dim oStartInfo As ProcessStartInfo = oProcess.StartInfo
 
-            wgtInfo.FileName = sTarget
-            wgtInfo.WorkingDirectory = sPath4Sys
-            wgtInfo.WindowStyle = ProcessWindowStyle.Normal
+            oStartInfo.FileName = sTarget
+            oStartInfo.WorkingDirectory = sPath4Sys
+            oStartInfo.WindowStyle = ProcessWindowStyle.Normal
 
-            wgt.Start()
+            oProcess.Start()
             Threading.Thread.Sleep(1200)    '暂停1.2秒
-            iProcessID = wgt.Id
+            iProcessID = oProcess.Id
 
             If iProcessID > 1 Then
                 Try
