@@ -20,7 +20,6 @@ Public Class Main
             Return 0
         Else
             For i = 0 To nCount - 1 Step 1
-                Dim s As String = p(i).ProcessName
                 iProcessID = p(i).Id
             Next
             Return 1

@@ -263,7 +263,6 @@ Module Module1
             Return 0
         End If
         For j As Integer = 0 To i - 1
-            Dim s As String = p(j).ProcessName
             iProcessID = p(j).Id
         Next
         Return 1
