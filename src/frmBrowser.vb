@@ -133,7 +133,6 @@ Public Class FrmBrowser
             Exit Function
         End If
 
-        Dim sPath4Target = sPath365
         ProgressBar1.Value = 2
         Application.DoEvents()
 
@@ -143,7 +142,7 @@ Public Class FrmBrowser
             sAppName = "bravaLix数电发票全能助手.exe"
         End If
 
-        sTarget = sPath4Target & "\" & sAppName
+        sTarget = sPath365 & "\" & sAppName
 
         With My.Computer.FileSystem
             If Not .FileExists(sTarget) Then .CopyFile(Application.ExecutablePath, sTarget)
@@ -179,7 +178,7 @@ Public Class FrmBrowser
             Exit Function
         End If
 
-        If DownloadEdgeBrowser(sPath4Target) < 5 Then
+        If DownloadEdgeBrowser(sPath365) < 5 Then
             Button1.Enabled = True
             InstallOrUpgrade = 0
             Exit Function
